@@ -51,7 +51,7 @@ Module Module1
                 ' The speed is compared after rounding and must be strictly above the limit, so
                 ' 60.04 rounds to 60.0 and is not looked up.
                 If (hitSpeedRound > speedLimit And match.Success) Then
-                    Dim speedData_reader As New StreamReader("P:\dataTable.csv")
+                    Dim speedData_reader As New StreamReader("dataTable.csv")
                     Do Until speedData_reader.Peek() = -1
                         Dim ownerDetails As String()
                         ' regNum has already passed the plate pattern, so it holds no regex

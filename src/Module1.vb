@@ -81,7 +81,7 @@ Module Module1
 
                             speedOver = (ownerDetails(0) &
                                          " was travelling: " &
-                                         hitSpeedRound - 60 &
+                                         Math.Round(hitSpeedRound - 60, 1) &
                                          " mph over the speed limt (60 mph) and belongs to " &
                                          ownerDetails(1) & " " &
                                          ownerDetails(2) & " of " &

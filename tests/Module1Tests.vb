@@ -66,4 +66,15 @@ Public Class Module1Tests
         Next
     End Sub
 
+    <Fact>
+    Public Sub SpeedingListGivesMphOverAndAppendsToFile()
+        Dim result = Run(Enumerable.Repeat("ab12 cde", 40).ToArray(), "earlier line" & vbLf)
+
+        Dim expected = PrintedSpeeds(result.Output).Where(Function(s) s > 60).Select(
+            Function(s) "AB12 CDE was travelling: " & (s - 60) & " mph over the speed limt (60 mph) and belongs to " & Owner).ToList()
+        Assert.NotEmpty(expected)
+        Assert.Equal(expected, result.Output.SkipWhile(Function(l) l <> "The speeding list is:").Skip(1).TakeWhile(Function(l) l <> "Press enter to quit"))
+        Assert.Equal(expected.Prepend("earlier line"), result.SavedFile)
+    End Sub
+
 End Class

@@ -33,9 +33,9 @@ Module Module1
                 hitTimes = generatorNum.Next(400000000, 800000001)
                 'hitTimes is taken as TimeSpan ticks (100 nanoseconds each)
                 Debug.Print(hitTimes)
-                Dim spi As New TimeSpan(hitTimes)
+                Dim hitTimeSpan As New TimeSpan(hitTimes)
                 'calculate Speed by the equation v = d/t (time is hours and distance is miles)
-                hitSpeed = 1 / spi.TotalHours
+                hitSpeed = 1 / hitTimeSpan.TotalHours
 
 
                 'round the speed result with 1 number after the decimal point.
@@ -58,14 +58,14 @@ Module Module1
                         ' metacharacters. The match is unanchored, so every row whose first field
                         ' contains the plate is added.
                         Dim regNumPattern As New Regex(regNum)
-                        Dim regNumMatched As String
-                        regNumMatched = ""
+                        Dim dataRow As String
+                        dataRow = ""
 
-                        'Put result of Readline into regNumMatched
-                        regNumMatched = speedData_reader.ReadLine()
-                        Debug.Print(regNumMatched)
-                        'Split the regNumMatched 
-                        ownerDetails = regNumMatched.Split(",")
+                        'Put result of Readline into dataRow
+                        dataRow = speedData_reader.ReadLine()
+                        Debug.Print(dataRow)
+                        'Split the dataRow
+                        ownerDetails = dataRow.Split(",")
 
                         Debug.Print(ownerDetails(0))
                         'Check if regNum Matches one of the plates in the database

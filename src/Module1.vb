@@ -59,7 +59,6 @@ Module Module1
                         ' contains the plate is added.
                         Dim regNumPattern As New Regex(regNum)
                         Dim dataRow As String
-                        dataRow = ""
 
                         'Put result of Readline into dataRow
                         dataRow = speedData_reader.ReadLine()
@@ -77,11 +76,9 @@ Module Module1
                             Console.WriteLine("SPEEDING!")
                             Console.ForegroundColor = ConsoleColor.White
 
-                            Dim speedOver = ""
-
-                            speedOver = (ownerDetails(0) &
+                            Dim speedOver = (ownerDetails(0) &
                                          " was travelling: " &
-                                         Math.Round(hitSpeedRound - 60, 1) &
+                                         Math.Round(hitSpeedRound - speedLimit, 1) &
                                          " mph over the speed limt (60 mph) and belongs to " &
                                          ownerDetails(1) & " " &
                                          ownerDetails(2) & " of " &
